@@ -384,7 +384,7 @@ namespace morisoba
 			int dw = workingRectangle.Width;
 			int dh = workingRectangle.Height;
 
-			exedir = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase);
+			exedir = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
 			iniFN = exedir + "\\morisoba.ini";
 			Pass = ini_mini.Gini("PASS", "", iniFN);
 			sknFN = ini_mini.Gini("SKN1", exedir + "\\def.bmp", iniFN);
@@ -452,7 +452,7 @@ namespace morisoba
 			sbuf[4] = (byte)((N & 0xff00) >> 8);
 			sbuf[5] = (byte)(N & 0xff);
 			UDPClient2 UDP;
-			IPEndPoint kenti = new IPEndPoint(IPAddress.Broadcast, 15075);
+			IPEndPoint kenti = new IPEndPoint(IPAddress.Parse(ini_mini.Gini("ADDR", IPAddress.Broadcast.ToString(), iniFN)), 15075);
 			UDP = new UDPClient2(15074);
 			UDP.Send(sbuf, 6, kenti);
 			System.Threading.Thread.Sleep(1000);
@@ -474,13 +474,13 @@ namespace morisoba
 				imgPtn = new System.Drawing.Bitmap(ptnFN);
 				gForm = System.Drawing.Graphics.FromImage(imgForm);
 				this.Refresh();
+				Panel1.Visible = false;
 			}
 			catch (Exception ex)
 			{
 				Interaction.MsgBox("ファイルの読み込みに失敗しました" + "\r\n" + "設定を見直して下さい", MsgBoxStyle.Critical);
 				Setting_Open();
 			}
-			Panel1.Visible = false;
 		}
 		private void Button1_Click(object sender, System.EventArgs e)
 		{
