@@ -22,7 +22,7 @@ Public Class Form2
     Private Sub subWndProc()
 
         Dim r() As Byte
-        Me.Visible = False
+        Me.Invoke(New MethodInvoker(AddressOf Me.Hide)) 'フォームを隠すのは UI スレッドで
         Dim udp As UDPClient2
         Dim remoteEndPoint As IPEndPoint
 
@@ -73,6 +73,7 @@ Public Class Form2
     End Sub
 
     Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
+        NotifyIcon1.Dispose() 'Mono の NotifyIcon は components に入らないので、ここで片付ける
         Me.Dispose()
     End Sub
 

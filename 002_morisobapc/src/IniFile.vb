@@ -17,19 +17,24 @@ Public Class IniFile
         ByVal nSize As Integer, _
         ByVal lpFileName As String) As Integer
 
-    Private Declare Function GetPrivateProfileStringB Lib "KERNEL32" Alias "GetPrivateProfileStringA" ( _
+    'Nothing を渡す宣言は DllImport で (Declare の ByRef 文字列は Mono では Nothing を渡せない)
+    <DllImport("KERNEL32", EntryPoint:="GetPrivateProfileStringA", CharSet:=CharSet.Ansi)> _
+    Private Shared Function GetPrivateProfileStringB( _
         ByVal lpApplicationName As String, _
         ByVal lpKeyName As String, _
         ByVal lpDefault As String, _
         ByVal lpReturnedString As IntPtr, _
         ByVal nSize As Integer, _
         ByVal lpFileName As String) As Integer
+    End Function
 
-    Private Declare Function WritePrivateProfileString Lib "KERNEL32" Alias "WritePrivateProfileStringA" ( _
+    <DllImport("KERNEL32", EntryPoint:="WritePrivateProfileStringA", CharSet:=CharSet.Ansi)> _
+    Private Shared Function WritePrivateProfileString( _
         ByVal lpApplicationName As String, _
         ByVal lpKeyName As String, _
         ByVal lpString As String, _
         ByVal lpFileName As String) As Integer
+    End Function
 
     Private Declare Function GetPrivateProfileSectionNames Lib "KERNEL32" Alias "GetPrivateProfileSectionNamesA" ( _
         ByVal lpszReturnBuffer As IntPtr, _
