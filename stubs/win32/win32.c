@@ -149,3 +149,39 @@ int WritePrivateProfileStringA(const char *app, const char *key, const char *val
 	if (!exists && done) return 1; /* nothing to delete */
 	return f && fclose(f) == 0;
 }
+
+/* Starts file with its parameters in the folder dir and does not wait for it: above 32 when it
+   started, 2 when the file does not exist. A bare program name is looked up on PATH. */
+int ShellExecuteA(void *hwnd, const char *op, const char *file, const char *params, const char *dir, int show)
+{
+	char *f = unix_path(file), *args = unix_path(params), *d = unix_path(dir), *c, *q, *cmd;
+	const char *path = getenv("PATH");
+	int found;
+	pid_t pid;
+	for (c = q = f; *c; c++)
+		if (*c != '"') *q++ = *c;
+	*q = 0;
+	found = *f && access(f, F_OK) == 0;
+	while (!found && *f && !strchr(f, '/') && path && *path) {
+		size_t n = strcspn(path, ":");
+		char *full = malloc(n + strlen(f) + 2);
+		sprintf(full, "%.*s/%s", (int)n, path, f);
+		found = access(full, X_OK) == 0;
+		free(full);
+		path += n + (path[n] == ':');
+	}
+	if (!found) { free(f); free(args); free(d); return 2; }
+	cmd = malloc(strlen(args) + 16);
+	sprintf(cmd, "exec \"$0\" %s", args);
+	pid = fork();
+	if (pid == 0) {
+		if (fork() == 0) {
+			if (*d && chdir(d) != 0) _exit(127);
+			execl("/bin/sh", "sh", "-c", cmd, f, (char *)NULL);
+		}
+		_exit(127);
+	}
+	if (pid > 0) waitpid(pid, NULL, 0);
+	free(f); free(args); free(d); free(cmd);
+	return pid > 0 ? 33 : 0;
+}

@@ -51,6 +51,67 @@ Public Class ReceiverTests
         Assert.True(ViewMode)
     End Sub
 
+    'もりそばが "soba" で番号 N を送る時のパケット
+    Shared Function Packet(ByVal N As Byte) As Byte()
+        Return New Byte() {&HE3, &H2A, &H9E, &H25, 0, N}
+    End Function
+
+    Shared Function Appears(ByVal fn As String) As Boolean
+        Dim until As Date = Now.AddSeconds(5)
+        Do Until File.Exists(fn) Or Now > until
+            System.Threading.Thread.Sleep(50)
+        Loop
+        Return File.Exists(fn)
+    End Function
+
+    Sub Receive(ByVal DT() As Byte)
+        Using f As New Form2
+            f.chkData(DT)
+            f.NotifyIcon1.Dispose()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub APacketWithPass1RunsItsProgram()
+        Dim made As String = Path.Combine(Dir, "made1")
+        File.Delete(made)
+        Pass1 = "E7D0966F"
+        IniFile.Wini("MAIN", "1", "1 touch " & made, Ini)
+        Receive(Packet(1))
+        Assert.True(Appears(made))
+    End Sub
+
+    <Fact>
+    Public Sub APacketWithPass2FollowsAChainToAProgramInItsFolder()
+        Dim folder As String = Path.Combine(Dir, "a b")
+        Directory.CreateDirectory(folder)
+        File.Delete(Path.Combine(folder, "made2"))
+        File.WriteAllText(Path.Combine(folder, "mk.sh"), "#!/bin/sh" & vbLf & "touch ""$1""" & vbLf)
+        Process.Start("chmod", "+x """ & Path.Combine(folder, "mk.sh") & """").WaitForExit()
+        Pass1 = "0"
+        Pass2 = "E7D0966F"
+        IniFile.Wini("MAIN", "2", "2 4", Ini)
+        IniFile.Wini("MAIN", "4", "1 """ & Path.Combine(folder, "mk.sh") & """ made2", Ini)
+        Receive(Packet(2))
+        Assert.True(Appears(Path.Combine(folder, "made2")))
+    End Sub
+
+    <Fact>
+    Public Sub APacketWithAnotherPasswordStartsNothing()
+        Dim made As String = Path.Combine(Dir, "made3")
+        File.Delete(made)
+        Pass1 = "12345678"
+        IniFile.Wini("MAIN", "1", "1 touch " & made, Ini)
+        Receive(Packet(1))
+        System.Threading.Thread.Sleep(1000)
+        Assert.False(File.Exists(made))
+    End Sub
+
+    <Fact>
+    Public Sub Split2KeepsAQuotedPathWithSpacesWhole()
+        Assert.Equal({"""C:\Program Files\a.exe""", "-x y"}, Split2("""C:\Program Files\a.exe"" -x y", 1))
+    End Sub
+
     <Fact>
     Public Sub APortInUseCannotBeOpenedAgain()
         Using first As New UDPClient2(15085)
