@@ -1,6 +1,5 @@
 'もりそばPC の IniFile, Form1 と受信 (Form2.chkData) を、プログラム自身のコードで試す
 Public Class ReceiverTests
-    Implements IDisposable
 
     Shared ReadOnly Dir As String = Path.GetDirectoryName(GetType(Form2).Assembly.Location)
     ReadOnly Ini As String = Path.Combine(Dir, "test_pc.ini")
@@ -10,10 +9,6 @@ Public Class ReceiverTests
         IniFilePath = Ini
         Pass1 = ""
         Pass2 = ""
-        ViewMode = False
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
         ViewMode = False
     End Sub
 
