@@ -10,7 +10,7 @@ cp stubs/win32/bin/libKERNEL32.so stubs/win32/bin/libSHELL32.so
 export LD_LIBRARY_PATH="$PWD/stubs/win32/bin${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 dotnet build morisoba.slnx -v q -nologo -clp:ErrorsOnly
 case "$1" in
-test) xvfb-run -a dotnet test morisoba.slnx --no-build --blame-hang-timeout 2min ;;
+test) for t in tests/*/; do xvfb-run -a dotnet test "$t" --no-build --blame-hang-timeout 2min; done ;;
 morisoba) exec mono 001_morisoba/src/bin/Debug/net48/morisoba.exe ;;
 morisobapc) exec mono 002_morisobapc/src/bin/Debug/net48/morisobapc.exe ;;
 *) echo "usage: $0 test|morisoba|morisobapc"; exit 2 ;;

@@ -22,7 +22,6 @@ Public Class Form2
     Private Sub subWndProc()
 
         Dim r() As Byte
-        Me.Invoke(New MethodInvoker(AddressOf Me.Hide)) 'フォームを隠すのは UI スレッドで
         Dim udp As UDPClient2
         Dim remoteEndPoint As IPEndPoint
 
@@ -80,6 +79,11 @@ Public Class Form2
     Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem1.Click
         Dim f1 As Form1 = New Form1
         f1.ShowDialog()
+    End Sub
+
+    'フォームは表示が済んでから UI スレッドで隠す (受信スレッドから隠すと Mono では止まる事がある)
+    Private Sub Form2_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+        Me.Visible = False
     End Sub
 
     Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

@@ -54,6 +54,7 @@ Public Class ReceiverTests
     Shared Function Appears(ByVal fn As String) As Boolean
         Dim until As Date = Now.AddSeconds(5)
         Do Until File.Exists(fn) Or Now > until
+            Application.DoEvents()
             System.Threading.Thread.Sleep(50)
         Loop
         Return File.Exists(fn)
@@ -62,7 +63,28 @@ Public Class ReceiverTests
     Sub Receive(ByVal DT() As Byte)
         Using f As New Form2
             f.chkData(DT)
-            f.NotifyIcon1.Dispose()
+            f.MenuItem3.PerformClick()
+        End Using
+    End Sub
+
+    'morisoba_pc.ini を読んで隠れ、15075 で受けたパケットを実行し、終了で閉じる
+    <Fact>
+    Public Sub StartListensAndRunsAPacketThenExits()
+        Dim made As String = Path.Combine(Dir, "made0")
+        File.Delete(made)
+        File.WriteAllText(Path.Combine(Dir, "morisoba_pc.ini"), "[MAIN]" & vbLf & "PASS1=E7D0966F" & vbLf & "1=1 touch " & made & vbLf)
+        Using f As New Form2, udp As New System.Net.Sockets.UdpClient
+            f.Show()
+            Dim until As Date = Now.AddSeconds(5)
+            Do While f.Visible And Now < until
+                Application.DoEvents()
+            Loop
+            Assert.False(f.Visible)
+            Assert.Equal("E7D0966F", Pass1)
+            udp.Send(Packet(1), 6, "127.0.0.1", 15075)
+            Assert.True(Appears(made))
+            f.MenuItem3.PerformClick()
+            Assert.True(f.IsDisposed)
         End Using
     End Sub
 
