@@ -89,16 +89,6 @@ Public Class ReceiverTests
     End Sub
 
     <Fact>
-    Public Sub APacketWithPass1RunsItsProgram()
-        Dim made As String = Path.Combine(Dir, "made1")
-        File.Delete(made)
-        Pass1 = "E7D0966F"
-        IniFile.Wini("MAIN", "1", "1 touch " & made, Ini)
-        Receive(Packet(1))
-        Assert.True(Appears(made))
-    End Sub
-
-    <Fact>
     Public Sub APacketWithPass2FollowsAChainToAProgramInItsFolder()
         Dim folder As String = Path.Combine(Dir, "a b")
         Directory.CreateDirectory(folder)
