@@ -454,9 +454,15 @@ namespace morisoba
 			UDPClient2 UDP;
 			IPEndPoint kenti = new IPEndPoint(IPAddress.Parse(ini_mini.Gini("ADDR", IPAddress.Broadcast.ToString(), iniFN)), 15075);
 			UDP = new UDPClient2(15074);
-			UDP.Send(sbuf, 6, kenti);
-			System.Threading.Thread.Sleep(1000);
-			UDP.Close();
+			try
+			{
+				UDP.Send(sbuf, 6, kenti);
+				System.Threading.Thread.Sleep(1000);
+			}
+			finally
+			{
+				UDP.Close();
+			}
 			UDP = null;
 		}
 		public void Setting_Open()
@@ -550,7 +556,7 @@ namespace morisoba
 				do
 				{
 					rdT = f.ReadLine();
-					s = Strings.Split(rdT, "=");
+					s = Strings.Split(rdT, "=", 2);
 					if (s[0] == KeyN)
 					{
 						Ret = s[1];
@@ -570,6 +576,7 @@ namespace morisoba
 			string[] s;
 			string rdT;
 			bool rep_f = false;
+			bool done = false;
 
 			if (File.Exists(FN))
 			{
@@ -597,16 +604,20 @@ namespace morisoba
 					{
 						Fo.WriteLine(KeyN + "=" + txt);
 					}
+					done = true;
 				}
 				catch (Exception e)
 				{
 				}
 				finally
 				{
-					Fo.Close();
-					Frd.Close();
-					File.Delete(FN);
-					File.Move(FN + ".new", FN);
+					Fo?.Close();
+					Frd?.Close();
+					if (done)
+					{
+						File.Delete(FN);
+						File.Move(FN + ".new", FN);
+					}
 				}
 			}
 			else //新規作成
@@ -621,7 +632,7 @@ namespace morisoba
 				}
 				finally
 				{
-					Fo.Close();
+					Fo?.Close();
 				}
 			}
 		}

@@ -36,7 +36,7 @@ Public Class Form2
 
         While True
             r = udp.Receive(remoteEndPoint)
-            If Not r Is Nothing Then
+            If Not r Is Nothing AndAlso r.Length >= 6 Then
                 chkData(r)
 
             End If

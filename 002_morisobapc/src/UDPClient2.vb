@@ -12,7 +12,7 @@ Public Class UDPClient2
     End Sub
 
     Public Overloads Function Receive(ByRef remoteEP As IPEndPoint) As Byte()
-        If MyBase.Client.Available <> 0 Then Return MyBase.Receive(remoteEP)
+        If MyBase.Client.Poll(0, SelectMode.SelectRead) Then Return MyBase.Receive(remoteEP)
         Return Nothing
     End Function
 

@@ -77,6 +77,15 @@ namespace morisoba.Tests
 			form.Tap(200, 200);
 			form.Button2.PerformClick();
 			Assert.False(form.Panel1.Visible);
+
+			// an ini that another program holds open is left as it was
+			using (File.Open(Ini, FileMode.Open, FileAccess.Read, FileShare.None))
+			{
+				form.Tap(200, 200);
+				form.TextBox1.Text = "soba";
+				form.Button1.PerformClick();
+			}
+			Assert.Contains("PASS=udon", File.ReadAllLines(Ini));
 		}
 
 		[Fact]

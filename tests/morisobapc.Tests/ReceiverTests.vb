@@ -81,6 +81,8 @@ Public Class ReceiverTests
             Loop
             Assert.False(f.Visible)
             Assert.Equal("E7D0966F", Pass1)
+            udp.Send(New Byte() {1, 2, 3}, 3, "127.0.0.1", 15075)
+            udp.Send(New Byte() {}, 0, "127.0.0.1", 15075)
             udp.Send(Packet(1), 6, "127.0.0.1", 15075)
             Assert.True(Appears(made))
             f.MenuItem3.PerformClick()
