@@ -452,11 +452,11 @@ namespace morisoba
 			sbuf[4] = (byte)((N & 0xff00) >> 8);
 			sbuf[5] = (byte)(N & 0xff);
 			UDPClient2 UDP;
-			IPEndPoint kenti = new IPEndPoint(IPAddress.Parse(ini_mini.Gini("ADDR", IPAddress.Broadcast.ToString(), iniFN)), 15075);
+			IPEndPoint remoteEP = new IPEndPoint(IPAddress.Parse(ini_mini.Gini("ADDR", IPAddress.Broadcast.ToString(), iniFN)), 15075);
 			UDP = new UDPClient2(15074);
 			try
 			{
-				UDP.Send(sbuf, 6, kenti);
+				UDP.Send(sbuf, 6, remoteEP);
 				System.Threading.Thread.Sleep(1000);
 			}
 			finally
