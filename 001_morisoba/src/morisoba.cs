@@ -404,10 +404,10 @@ namespace morisoba
 				int G;
 				int B;
 				Color p = imgPtn.GetPixel(e.X, e.Y);
-				R = (int)Math.Round(Conversion.Int(p.R / 32.0));
-				G = (int)Math.Round(Conversion.Int(p.G / 32.0));
-				B = (int)Math.Round(Conversion.Int(p.B / 32.0));
-				int N = (int)(R * 64 + G * 8 + B);
+				R = p.R / 32;
+				G = p.G / 32;
+				B = p.B / 32;
+				int N = R * 64 + G * 8 + B;
 				chkNum(N);
 			}
 		}
