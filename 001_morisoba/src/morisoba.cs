@@ -571,8 +571,8 @@ namespace morisoba
 		}
 		public static void Wini(string KeyN, string txt, string FN)
 		{
-			StreamReader Frd = default(StreamReader); //読込
-			StreamWriter Fo = default(StreamWriter); //書込
+			StreamReader Frd = null; //読込
+			StreamWriter Fo = null; //書込
 			string[] s;
 			string rdT;
 			bool rep_f = false;
@@ -702,9 +702,7 @@ namespace morisoba
 		}
 		public int crc(string buf, long len)
 		{
-			int ret = 0;
-			ret = update_crc(-1, buf, len) ^ -1;
-			return ret;
+			return update_crc(-1, buf, len) ^ -1;
 		}
 	}
 }
